@@ -290,6 +290,31 @@ Public Class aitextrap_dataimport
     End Sub
 
     ''' <summary>
+    ''' A licence is good for its own company while the library's active users are within its
+    ''' number of users. A trial is good while they are within TRIAL_LIMIT.
+    ''' </summary>
+    Function CheckLicence(ByRef applicationContext As AuthorIT.API.ApplicationContext, ByVal licence As Licence) As Boolean
+        Dim ActiveUsers As Integer = CommonAuthorITProcs.GetNumberOfActiveUsers(applicationContext)
+        Dim CompanyName As String = CommonAuthorITProcs.GetCompanyName(applicationContext)
+
+        WriteLogDebug(2, "Active users: " & ActiveUsers)
+        If licence.IsTrial Then
+            If ActiveUsers > TRIAL_LIMIT Then
+                WriteLogDebug(1, "ERROR: The trial allows " & TRIAL_LIMIT & " active users; the library has " & ActiveUsers & ".")
+                Return False
+            End If
+            WriteLogDebug(1, "TRIAL version: each topic is marked as created with the trial version.")
+        ElseIf licence.CompanyName <> CompanyName Then
+            WriteLogDebug(1, "ERROR: The licence is for " & licence.CompanyName & ", not for " & CompanyName & ".")
+            Return False
+        ElseIf ActiveUsers > licence.NumberOfUsers Then
+            WriteLogDebug(1, "ERROR: The licence allows " & licence.NumberOfUsers & " active users; the library has " & ActiveUsers & ".")
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
     ''' The outputs are set only when the ID exists and is a topic. On False they keep whatever the
     ''' caller passed in.
     ''' </summary>
