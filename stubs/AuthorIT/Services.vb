@@ -46,12 +46,16 @@ Namespace AuthorIT.API.Services
             Return element
         End Function
 
-        Protected Shared Function NextObjectId(ByVal doc As XmlDocument) As Integer
+        ''' <summary>A new topic or hyperlink object in the library, under the next free object id.</summary>
+        Protected Shared Function AddObject(ByVal doc As XmlDocument, ByVal kind As String) As XmlElement
             Dim highest As Integer = 0
-            For Each element As XmlElement In doc.SelectNodes("/Library/*[self::Topic or self::Hyperlink]")
-                highest = Math.Max(highest, CInt(element.GetAttribute("Id")))
+            For Each existing As XmlElement In doc.SelectNodes("/Library/*[self::Topic or self::Hyperlink]")
+                highest = Math.Max(highest, CInt(existing.GetAttribute("Id")))
             Next
-            Return highest + 1
+            Dim element As XmlElement = doc.CreateElement(kind)
+            element.SetAttribute("Id", (highest + 1).ToString())
+            doc.DocumentElement.AppendChild(element)
+            Return element
         End Function
 
         Protected Shared Function IntegerAttribute(ByVal element As XmlElement, ByVal name As String) As Integer
@@ -194,14 +198,12 @@ Namespace AuthorIT.API.Services
                 .BasedOnId = IntegerAttribute(element, "BasedOnId")}
         End Function
 
-        ''' <summary>Adds the topic, with empty text, under the next free object id.</summary>
+        ''' <summary>Adds the topic, with empty text.</summary>
         Public Function Create(ByVal topic As Dto.Topic) As Dto.Topic
             Dim doc As XmlDocument = LoadLibrary()
-            Dim element As XmlElement = doc.CreateElement("Topic")
-            topic.ObjectId = NextObjectId(doc)
-            element.SetAttribute("Id", topic.ObjectId.ToString())
+            Dim element As XmlElement = AddObject(doc, "Topic")
+            topic.ObjectId = IntegerAttribute(element, "Id")
             element.AppendChild(doc.CreateElement("Text"))
-            doc.DocumentElement.AppendChild(element)
             WriteTopic(element, topic)
             SaveLibrary(doc)
             Return topic
@@ -246,12 +248,11 @@ Namespace AuthorIT.API.Services
     Public Class Hyperlink
         Inherits ServiceBase
 
-        ''' <summary>Adds the hyperlink object under the next free object id.</summary>
+        ''' <summary>Adds the hyperlink object.</summary>
         Public Function Create(ByVal hyperlink As Dto.Hyperlink) As Dto.Hyperlink
             Dim doc As XmlDocument = LoadLibrary()
-            Dim element As XmlElement = doc.CreateElement("Hyperlink")
-            hyperlink.ObjectId = NextObjectId(doc)
-            element.SetAttribute("Id", hyperlink.ObjectId.ToString())
+            Dim element As XmlElement = AddObject(doc, "Hyperlink")
+            hyperlink.ObjectId = IntegerAttribute(element, "Id")
             element.SetAttribute("FolderId", hyperlink.FolderId.ToString())
             element.SetAttribute("Description", hyperlink.Description)
             For Each topicId As Integer In hyperlink.TopicTargets
@@ -259,7 +260,6 @@ Namespace AuthorIT.API.Services
                 target.SetAttribute("TopicId", topicId.ToString())
                 element.AppendChild(target)
             Next
-            doc.DocumentElement.AppendChild(element)
             SaveLibrary(doc)
             Return hyperlink
         End Function
