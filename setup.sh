@@ -21,7 +21,7 @@ for name in "Microsoft Excel Driver (*.xls, *.xlsx, *.xlsm, *.xlsb)" "Microsoft 
 done
 
 # The sample: a copy of the library and a workbook made from its SQL script.
+rm -rf examples/sample/work
 mkdir -p examples/sample/work
 cp examples/sample/library.xml examples/sample/work/library.xml
-rm -f examples/sample/work/parts.xlsx
 sqlite3 examples/sample/work/parts.xlsx < examples/sample/workbook.sql
