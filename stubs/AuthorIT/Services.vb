@@ -158,7 +158,7 @@ Namespace AuthorIT.API.Services
         Public Function GetObjectBriefs(ByVal objectIds As List(Of Integer)) As List(Of Dto.ObjectBrief)
             Dim doc As XmlDocument = LoadLibrary()
             Dim briefs As New List(Of Dto.ObjectBrief)
-            For Each objectId As Integer In If(objectIds, New List(Of Integer))
+            For Each objectId As Integer In objectIds
                 Dim element As XmlElement = FindObject(doc, objectId)
                 If element IsNot Nothing Then briefs.Add(Brief(element))
             Next

@@ -24,10 +24,10 @@ Public Class LicenceTests
             "<Group Id=""3"" Name=""Reviewers""><Member UserId=""3"" /><Member UserId=""4"" /><Member UserId=""5"" /></Group>"
         Dim sixActive As String = fiveActive & "<Group Id=""4"" Name=""Guests""><Member UserId=""6"" /></Group>"
 
-        For Each library As String In {fiveActive, sixActive}
+        For Each allowed As Boolean In {True, False}
             Dim folder As String = NewFolder()
-            Dim context As AuthorIT.API.ApplicationContext = Login(MakeLibrary(folder, "", "<Text />", library))
-            Assert.Equal(library Is fiveActive, plugin.CheckLicence(context, New Licence("", folder)))
+            Dim context As AuthorIT.API.ApplicationContext = Login(MakeLibrary(folder, "", "<Text />", If(allowed, fiveActive, sixActive)))
+            Assert.Equal(allowed, plugin.CheckLicence(context, New Licence("", folder)))
         Next
     End Sub
 
