@@ -1,6 +1,6 @@
 Public Class AuthoritAuthentication
     ''' <summary>
-    ''' With 0, a refresh is due once the Minutes part of the elapsed time reaches 1.
+    ''' With 0, a refresh is due once a whole minute has passed.
     ''' </summary>
     Const ReAuthenticateTime As Integer = 0
 
@@ -31,9 +31,8 @@ Public Class AuthoritAuthentication
 
     Public Sub ReAuthenitcateIfNessary(ByRef response As AuthorIT.API.Dto.LoginResponse)
         Dim elapsedTime As TimeSpan = DateTime.Now - _RunningTimer
-        ' Minutes is the 0-59 component of the span, not the total: 75 minutes gives 15.
-        If elapsedTime.Minutes > ReAuthenticateTime Then
-            Logs.WriteLogDebug(1, "Refreshing token after (min): " & elapsedTime.Minutes)
+        If Int(elapsedTime.TotalMinutes) > ReAuthenticateTime Then
+            Logs.WriteLogDebug(1, "Refreshing token after (min): " & Int(elapsedTime.TotalMinutes))
             Try
                 _authentication.RefreshToken()
                 _RunningTimer = DateTime.Now

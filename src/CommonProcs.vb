@@ -34,6 +34,8 @@ Module CommonProcs
     End Function
 
     Public Sub LoadXMLstring(ByVal XMLText As String, ByRef XMLDoc As XmlDocument, ByRef XMLns As XmlNamespaceManager)
+        ' As elsewhere in the plug-in, a space between two elements is text and is kept.
+        XMLDoc.PreserveWhitespace = True
         XMLDoc.LoadXml(XMLText)
     End Sub
 

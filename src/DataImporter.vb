@@ -244,10 +244,13 @@ Module DataImporter
                   Dim myHyperlinkObjectID As Integer = GetHyperlinkObjectForTopic(objectService, hyperlinkService, TargetTopicObjectBrief, CurrentFolderID)
                   Logs.WriteLogDebug(2, "Creating a link to target topic " + TargetTopicObjectBrief.ObjectId.ToString + " using link object " + myHyperlinkObjectID.ToString)
 
-                  ' Substitute in the hyperlink reference string
-                  pattern = "\[\[Ref:" + InternalTopicID + ":(.*?)\]\]"
-                  Logs.WriteLogDebug(3, "    Pattern String: " + pattern)
-                  strReturnText = Regex.Replace(strReturnText, pattern, "<href id=" + Chr(34) + myHyperlinkObjectID.ToString + Chr(34) + ">${1}</href>", RegexOptions.IgnoreCase)
+                  ' Substitute in the hyperlink reference string. With no link object (0) the
+                  ' token stays, and the unresolved placeholder is reported.
+                  If myHyperlinkObjectID > 0 Then
+                     pattern = "\[\[Ref:" + Regex.Escape(InternalTopicID) + ":(.*?)\]\]"
+                     Logs.WriteLogDebug(3, "    Pattern String: " + pattern)
+                     strReturnText = Regex.Replace(strReturnText, pattern, "<href id=" + Chr(34) + myHyperlinkObjectID.ToString + Chr(34) + ">${1}</href>", RegexOptions.IgnoreCase)
+                  End If
 
                Else
                   Logs.WriteLogDebug(1, "WARNING: Mapped Author-it object is not a topic: " + myAuthorITTopicID.ToString)

@@ -258,7 +258,7 @@ Module DataImporterDB
         Return IsOK
     End Function
 
-    Public Function GetFieldDataType(ByRef TableName As String, ByRef FieldName As String, ByRef DataType As DbType) As Boolean
+    Public Function GetFieldDataType(ByRef TableName As String, ByRef FieldName As String, ByRef DataType As Integer) As Boolean
         Dim IsOK As Boolean = True
 
         Logs.WriteLogDebug(4, "Inside GetFieldDataType for table: " & TableName & " field " & FieldName)
@@ -313,24 +313,25 @@ Module DataImporterDB
 
                 Logs.WriteLogDebug(4, "Query Count: " & QueryCount)
                 DBCommand = New OdbcCommand(sql, DBConnection)
-                Dim dr As OdbcDataReader = DBCommand.ExecuteReader(CommandBehavior.Default)
-                QueryCount += 1
+                Using dr As OdbcDataReader = DBCommand.ExecuteReader(CommandBehavior.Default)
+                    QueryCount += 1
 
-                ' Cleared after the query runs, so a failed query leaves the caller's previous IDs
-                ' in place.
-                IDs.Clear()
-                Logs.WriteLogDebug(3, "Getting IDs:")
+                    ' Cleared after the query runs, so a failed query leaves the caller's previous IDs
+                    ' in place.
+                    IDs.Clear()
+                    Logs.WriteLogDebug(3, "Getting IDs:")
 
-                While dr.Read()
-                    Logs.WriteLogDebug(3, dr.GetValue(0).ToString)
+                    While dr.Read()
+                        Logs.WriteLogDebug(3, dr.GetValue(0).ToString)
 
-                    'Make sure the ID is not blank
-                    If Trim(dr.GetValue(0).ToString) <> "" Then
-                        IDs.Add(dr.GetValue(0).ToString, dr.GetValue(0).ToString)
-                    Else
-                        Logs.WriteLogDebug(2, IDColumnName & " field has no value. Not adding to list of IDs to process.")
-                    End If
-                End While
+                        'Make sure the ID is not blank
+                        If Trim(dr.GetValue(0).ToString) <> "" Then
+                            IDs.Add(dr.GetValue(0).ToString, dr.GetValue(0).ToString)
+                        Else
+                            Logs.WriteLogDebug(2, IDColumnName & " field has no value. Not adding to list of IDs to process.")
+                        End If
+                    End While
+                End Using
             Catch ex As Exception
                 Logs.WriteLogDebug(1, "ERROR: Could not get ID values for table " & TableName & " and column " & IDColumnName & ": " & ex.Message)
 
@@ -363,31 +364,32 @@ Module DataImporterDB
                 Logs.WriteLogDebug(3, "SQL: " & sql)
                 Logs.WriteLogDebug(4, "Query Count: " & QueryCount)
                 DBCommand = New OdbcCommand(sql, DBConnection)
-                Dim dr As OdbcDataReader = DBCommand.ExecuteReader(CommandBehavior.Default)
-                QueryCount += 1
-                Dim CurrentField As String
-                Dim CurrentFieldValue As String
+                Using dr As OdbcDataReader = DBCommand.ExecuteReader(CommandBehavior.Default)
+                    QueryCount += 1
+                    Dim CurrentField As String
+                    Dim CurrentFieldValue As String
 
-                'Initialize the TopicDescription with the template description
-                TopicDescription = TemplateDescription
+                    'Initialize the TopicDescription with the template description
+                    TopicDescription = TemplateDescription
 
-                ' Only the first matching row is used. If there is none, reading a field throws
-                ' and the Catch returns False with an empty description.
-                dr.Read()
-                'For each field name - replace the the corresponding data field name in TopicDescription with the data value from the data
-                For Each CurrentField In FieldNames.Keys
-                    If IsDBNull(dr(CurrentField)) Then
-                        CurrentFieldValue = ""
-                    Else
-                        CurrentFieldValue = dr(CurrentField)
-                    End If
+                    ' Only the first matching row is used. If there is none, reading a field throws
+                    ' and the Catch returns False with an empty description.
+                    dr.Read()
+                    'For each field name - replace the the corresponding data field name in TopicDescription with the data value from the data
+                    For Each CurrentField In FieldNames.Keys
+                        If IsDBNull(dr(CurrentField)) Then
+                            CurrentFieldValue = ""
+                        Else
+                            CurrentFieldValue = dr(CurrentField)
+                        End If
 
-                    ' Placeholders have the form [[FieldName]] and are matched case-sensitively.
-                    ' "[[Name]] - [[Code]]" with Pump and P1 gives "Pump - P1". Unlike the topic
-                    ' text, values are not XML-escaped here.
-                    TopicDescription = Replace(TopicDescription, "[[" & CurrentField & "]]", CurrentFieldValue)
-                Next
-                Logs.WriteLogDebug(3, "Resolved description: " & TopicDescription)
+                        ' Placeholders have the form [[FieldName]] and are matched case-sensitively.
+                        ' "[[Name]] - [[Code]]" with Pump and P1 gives "Pump - P1". Unlike the topic
+                        ' text, values are not XML-escaped here.
+                        TopicDescription = Replace(TopicDescription, "[[" & CurrentField & "]]", CurrentFieldValue)
+                    Next
+                    Logs.WriteLogDebug(3, "Resolved description: " & TopicDescription)
+                End Using
 
             Catch ex As Exception
                 Logs.WriteLogDebug(1, "ERROR: Could not resolve headings for ID: " & ID & ": " & ex.Message)
@@ -518,7 +520,9 @@ Module DataImporterDB
 
                                 Dim xmlnode As Xml.XmlNode
 
-                                For Each xmlnode In XMLelemList
+                                ' The list is copied first, because SelectNodes reads it
+                                ' lazily and a removal would skip the nodes after it.
+                                For Each xmlnode In XMLelemList.Cast(Of Xml.XmlNode)().ToList()
                                     ' InnerText ignores markup, so a paragraph holding only
                                     ' elements without text counts as empty and is removed.
                                     ' Because whitespace is preserved, a paragraph holding only
@@ -596,7 +600,8 @@ Module DataImporterDB
 
                 Dim xmlnodeTable As Xml.XmlNode
 
-                For Each xmlnodeTable In XMLelemListTables
+                ' Copied first, as for the paragraphs above.
+                For Each xmlnodeTable In XMLelemListTables.Cast(Of Xml.XmlNode)().ToList()
                     ' This runs on the joined text after the paragraph pass. A table whose cells
                     ' were kept by the td rule is still removed when the whole table has no text.
                     If xmlnodeTable.InnerText = "" Then
@@ -771,19 +776,21 @@ Module DataImporterDB
     End Function
 
     Public Function SQLEscapeFieldValue(ByRef TableName As String, ByRef IDFieldName As String, ByRef IDValue As String) As String
-        Dim DataType As DbType
+        Dim DataType As Integer
         Dim EscapedValue As String = ""
 
         ' A False result here only means an exception in the schema lookup. If no schema row
         ' matches, GetFieldDataType still returns True and DataType keeps its default 0, which is
-        ' DbType.AnsiString, so the value is quoted.
+        ' quoted.
         If GetFieldDataType(TableName, IDFieldName, DataType) = False Then
             Logs.WriteLogDebug(1, "ERROR: Could not get datatype.")
             ' Single quotes are doubled inside the literal, so O'Brien becomes 'O''Brien'.
             EscapedValue = "'" & Replace(IDValue, "'", "''") & "'"
         Else
+            ' DATA_TYPE is the driver's ODBC SQL type code, not a DbType: SQL_CHAR (1) and
+            ' SQL_VARCHAR (12) are text, and the long and wide text types are negative.
             Select Case DataType
-                Case DbType.String, DbType.StringFixedLength, DbType.AnsiString, DbType.AnsiStringFixedLength
+                Case 0, 1, 12
                     EscapedValue = "'" & Replace(IDValue, "'", "''") & "'"
                 Case Is < 0
                     EscapedValue = "'" & Replace(IDValue, "'", "''") & "'"
@@ -806,8 +813,8 @@ Module DataImporterDB
     End Function
 
     ''' <summary>
-    ''' This logs the numeric code of each DbType so that the code logged by SQLEscapeFieldValue can
-    ''' be matched to a name.
+    ''' This logs the numeric code of each DbType. The code that SQLEscapeFieldValue logs is an ODBC
+    ''' SQL type code, not one of these.
     ''' </summary>
     Public Sub ListDataType()
         Logs.WriteLogDebug(4, "Data Types:")

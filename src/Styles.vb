@@ -131,20 +131,20 @@ Module Styles
                         ' The unwrap is a string replace on the parent's InnerXml. It only takes
                         ' effect when the element serializes as exactly this text, with id as its
                         ' only attribute. Every identical span in that parent is unwrapped at
-                        ' once.
+                        ' once, and each one is counted by the length it took away.
                         Dim strFindText As String = "<cs id=" + Chr(34) + FindStyle + Chr(34) + ">" + strCharStyleText + "</cs>"
                         Logs.WriteLogDebug(2, "Replace Match: '" + strFindText + "'")
                         Dim strReplaceText As String = Replace(myPrevNode.InnerXml, strFindText, strCharStyleText)
                         Logs.WriteLogDebug(2, "Replace Text:                 " + strReplaceText)
+                        ReplaceCount = ReplaceCount + (Len(myPrevNode.InnerXml) - Len(strReplaceText)) \ (Len(strFindText) - Len(strCharStyleText))
                         myPrevNode.InnerXml = strReplaceText
-                        ReplaceCount = ReplaceCount + 1
                      Else
                         Logs.WriteLogDebug(2, "ERROR: PrevNode is NOTHING")
                      End If
 
                   Else
                      ' Replace the style with the replacement style.
-                     TextNode.Attributes(0).Value = ReplaceStyle
+                     TextNode.Attributes("id").Value = ReplaceStyle
                      ReplaceCount = ReplaceCount + 1
                   End If
 

@@ -256,8 +256,8 @@ Public Class aitextrap_dataimport
                     ElseIf Not PerformMerge(objectService, styleService, hyperlinkService, topicService, CurrentFolderID, MergeParams, TemplateDescription, TemplateText, TemplateBasedOnID) Then
                         WriteLog("ERROR: Error creating merged topics.")
                     Else
-                        ' Closing the connection and refreshing the folder happen only when the
-                        ' merge reports success.
+                        ' Refreshing the folder happens only when the merge reports success. The
+                        ' connection is also closed in Finally, whatever the outcome.
                         DataImporterDB.CloseConnection()
 
                         'Refresh screen to show new objects.
@@ -285,6 +285,8 @@ Public Class aitextrap_dataimport
 
             ' This step registers the library usage.
             accountService.Logout()
+            DataImporterDB.CloseConnection()
+            dlgDataImporter.Dispose()
 
         End Try
     End Sub
@@ -545,7 +547,7 @@ Public Class aitextrap_dataimport
                         ' "[[" is the hyperlink placeholder marker from the template, so any left
                         ' over means a placeholder was not resolved. This only warns; the save
                         ' above is not undone.
-                        If InStr(DataTopicDescription, "[[", CompareMethod.Text) > 0 Or InStr(DataTopicText, "[[", CompareMethod.Text) > 0 Then
+                        If InStr(NewTopic.Description, "[[", CompareMethod.Text) > 0 Or InStr(DataTopicText, "[[", CompareMethod.Text) > 0 Then
                             WriteLogDebug(1, "WARNING: Unresolved placeholder in topic: " & NewTopic.ObjectId & " (that is, the string '[[' exists in the topic description or topic text.")
                         End If
                     Else

@@ -515,7 +515,7 @@ Public Class frmDataImporter
 
         ' Dictionary.Add throws on an existing key, so FinishWizard can succeed only once per form
         ' instance.
-        MergeParams.Add("MergeSourceType", "Excel")
+        MergeParams.Add("MergeSourceType", SourceType)
         MergeParams.Add("MergeSource", WorkingFileName)
         MergeParams.Add("MergeImportTable", cmbImportTable.SelectedValue)
         MergeParams.Add("MergeMappingTable", cmbAuthorITMappingWorksheet.SelectedValue)

@@ -6,6 +6,12 @@ Public Class DataSourceTests
         Dim folder As String = NewFolder()
         Dim workbook As String = MakePartsWorkbook(folder)
         MakeTable(workbook, "Notes", {"Text"})
+        ' A text ID column that the driver reports as VARCHAR, holding an ID that looks like a number.
+        Using connection As New Data.Odbc.OdbcConnection("Driver={Microsoft Excel Driver (*.xls, *.xlsx, *.xlsm, *.xlsb)};DBQ=" & workbook)
+            connection.Open()
+            Run(connection, "CREATE TABLE [Codes$] ([ID] VARCHAR(255), [Name] VARCHAR(255))")
+            Run(connection, "INSERT INTO [Codes$] VALUES (?, ?)", "007", "Pump")
+        End Using
 
         Assert.False(DataImporterDB.SetExcelConnectionString(IO.Path.Combine(folder, "missing.xlsx")))
         Assert.True(DataImporterDB.SetExcelConnectionString(workbook))
@@ -13,7 +19,7 @@ Public Class DataSourceTests
         Try
             Dim sheets As New Dictionary(Of String, String)
             Assert.True(DataImporterDB.GetTableNames(sheets, frmDataImporter.SOURCE_EXCEL))
-            Assert.Equal({"Mapping", "Parts"}, sheets.Keys.OrderBy(Function(k) k))
+            Assert.Equal({"Codes", "Mapping", "Parts"}, sheets.Keys.OrderBy(Function(k) k))
             Assert.Equal("Parts$", sheets("Parts"))
 
             Dim columns As New Dictionary(Of String, String)
@@ -25,6 +31,10 @@ Public Class DataSourceTests
             Dim ids As New Dictionary(Of String, String)
             Assert.True(DataImporterDB.GetIDs("Parts$", "ID", ids))
             Assert.Equal({"P1", "P2"}, ids.Keys)
+
+            Dim description As String = ""
+            Assert.True(DataImporterDB.ResolveTemplateHeadings(Nothing, "Codes$", "ID", "007", New Dictionary(Of String, String) From {{"Name", "Name"}}, "[[Name]] part", description))
+            Assert.Equal("Pump part", description)
 
             Assert.Equal(-1, DataImporterDB.GetAuthorITID("Mapping$", "P1"))
             Assert.True(DataImporterDB.UpdateMapping("Mapping$", "P1", 101))

@@ -54,6 +54,7 @@ Public Class WizardTests
             Assert.Equal(1, AnsweringMessageBoxes(DialogResult.Yes, Sub() wizard.btnNext.PerformClick()))
             Assert.Equal(DialogResult.OK, wizard.DialogResult)
 
+            Assert.Equal(frmDataImporter.SOURCE_EXCEL, wizard.MergeParams("MergeSourceType"))
             Assert.Equal(workbook, wizard.MergeParams("MergeSource"))
             Assert.Equal("Parts$", wizard.MergeParams("MergeImportTable"))
             Assert.Equal("Mapping$", wizard.MergeParams("MergeMappingTable"))
