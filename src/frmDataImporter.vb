@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 Imports System.IO
-Imports AuthorITAPI
-Imports AuthorITExtensibility
+Imports AuthorIT.API
+Imports AuthorIT.Extensibility
 
 ''' <summary>
 ''' Collects the import settings step by step. On Finish it fills MergeParams, sets DialogResult to
