@@ -23,49 +23,49 @@ Partial Class frmDataImporter
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmDataImporter))
-        Me.Label1 = New System.Windows.Forms.Label()
+        Me.lblImportFrom = New System.Windows.Forms.Label()
         Me.btnSelectSource = New System.Windows.Forms.Button()
         Me.txtSource = New System.Windows.Forms.TextBox()
         Me.dlgOpenSource = New System.Windows.Forms.OpenFileDialog()
         Me.PanelWelcome = New System.Windows.Forms.Panel()
         Me.btnClearDefaults = New System.Windows.Forms.Button()
         Me.cmbSourceType = New System.Windows.Forms.ComboBox()
-        Me.PanelSelectExcel = New System.Windows.Forms.Panel()
+        Me.PanelSelectSource = New System.Windows.Forms.Panel()
         Me.lblSelectSource = New System.Windows.Forms.Label()
         Me.btnCancel = New System.Windows.Forms.Button()
         Me.btnNext = New System.Windows.Forms.Button()
         Me.btnBack = New System.Windows.Forms.Button()
         Me.PanelImportTable = New System.Windows.Forms.Panel()
-        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.txtImportSettingsInfo = New System.Windows.Forms.TextBox()
         Me.txtAuthorItBoilerplateTopic = New System.Windows.Forms.TextBox()
         Me.cmbImportTable = New System.Windows.Forms.ComboBox()
-        Me.Label7 = New System.Windows.Forms.Label()
+        Me.lblBoilerplateTopic = New System.Windows.Forms.Label()
         Me.lblImportTable = New System.Windows.Forms.Label()
         Me.lblIDField = New System.Windows.Forms.Label()
         Me.cmbIDColumn = New System.Windows.Forms.ComboBox()
         Me.PanelMappings = New System.Windows.Forms.Panel()
         Me.cmbAuthorITMappingWorksheet = New System.Windows.Forms.ComboBox()
         Me.lblMappingTable = New System.Windows.Forms.Label()
-        Me.PictureBox1 = New System.Windows.Forms.PictureBox()
+        Me.picBanner = New System.Windows.Forms.PictureBox()
         Me.lblPluginName = New System.Windows.Forms.Label()
         Me.lblStep = New System.Windows.Forms.Label()
-        Me.LinkLabel1 = New System.Windows.Forms.LinkLabel()
+        Me.lnkHelp = New System.Windows.Forms.LinkLabel()
         Me.lnkMoreInfo = New System.Windows.Forms.LinkLabel()
         Me.PanelWelcome.SuspendLayout()
-        Me.PanelSelectExcel.SuspendLayout()
+        Me.PanelSelectSource.SuspendLayout()
         Me.PanelImportTable.SuspendLayout()
         Me.PanelMappings.SuspendLayout()
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.picBanner, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
-        'Label1
+        'lblImportFrom
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(5, 9)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(65, 13)
-        Me.Label1.TabIndex = 0
-        Me.Label1.Text = "Import From:"
+        Me.lblImportFrom.AutoSize = True
+        Me.lblImportFrom.Location = New System.Drawing.Point(5, 9)
+        Me.lblImportFrom.Name = "lblImportFrom"
+        Me.lblImportFrom.Size = New System.Drawing.Size(65, 13)
+        Me.lblImportFrom.TabIndex = 0
+        Me.lblImportFrom.Text = "Import From:"
         '
         'btnSelectSource
         '
@@ -91,7 +91,7 @@ Partial Class frmDataImporter
         '
         Me.PanelWelcome.Controls.Add(Me.btnClearDefaults)
         Me.PanelWelcome.Controls.Add(Me.cmbSourceType)
-        Me.PanelWelcome.Controls.Add(Me.Label1)
+        Me.PanelWelcome.Controls.Add(Me.lblImportFrom)
         Me.PanelWelcome.Location = New System.Drawing.Point(10, 120)
         Me.PanelWelcome.Name = "PanelWelcome"
         Me.PanelWelcome.Size = New System.Drawing.Size(662, 43)
@@ -116,15 +116,15 @@ Partial Class frmDataImporter
         Me.cmbSourceType.Size = New System.Drawing.Size(337, 21)
         Me.cmbSourceType.TabIndex = 2
         '
-        'PanelSelectExcel
+        'PanelSelectSource
         '
-        Me.PanelSelectExcel.Controls.Add(Me.lblSelectSource)
-        Me.PanelSelectExcel.Controls.Add(Me.btnSelectSource)
-        Me.PanelSelectExcel.Controls.Add(Me.txtSource)
-        Me.PanelSelectExcel.Location = New System.Drawing.Point(10, 169)
-        Me.PanelSelectExcel.Name = "PanelSelectExcel"
-        Me.PanelSelectExcel.Size = New System.Drawing.Size(662, 68)
-        Me.PanelSelectExcel.TabIndex = 6
+        Me.PanelSelectSource.Controls.Add(Me.lblSelectSource)
+        Me.PanelSelectSource.Controls.Add(Me.btnSelectSource)
+        Me.PanelSelectSource.Controls.Add(Me.txtSource)
+        Me.PanelSelectSource.Location = New System.Drawing.Point(10, 169)
+        Me.PanelSelectSource.Name = "PanelSelectSource"
+        Me.PanelSelectSource.Size = New System.Drawing.Size(662, 68)
+        Me.PanelSelectSource.TabIndex = 6
         '
         'lblSelectSource
         '
@@ -165,10 +165,10 @@ Partial Class frmDataImporter
         'PanelImportTable
         '
         Me.PanelImportTable.Controls.Add(Me.lnkMoreInfo)
-        Me.PanelImportTable.Controls.Add(Me.TextBox1)
+        Me.PanelImportTable.Controls.Add(Me.txtImportSettingsInfo)
         Me.PanelImportTable.Controls.Add(Me.txtAuthorItBoilerplateTopic)
         Me.PanelImportTable.Controls.Add(Me.cmbImportTable)
-        Me.PanelImportTable.Controls.Add(Me.Label7)
+        Me.PanelImportTable.Controls.Add(Me.lblBoilerplateTopic)
         Me.PanelImportTable.Controls.Add(Me.lblImportTable)
         Me.PanelImportTable.Controls.Add(Me.lblIDField)
         Me.PanelImportTable.Controls.Add(Me.cmbIDColumn)
@@ -177,18 +177,18 @@ Partial Class frmDataImporter
         Me.PanelImportTable.Size = New System.Drawing.Size(662, 109)
         Me.PanelImportTable.TabIndex = 10
         '
-        'TextBox1
+        'txtImportSettingsInfo
         '
-        Me.TextBox1.BackColor = System.Drawing.Color.White
-        Me.TextBox1.BorderStyle = System.Windows.Forms.BorderStyle.None
-        Me.TextBox1.Enabled = False
-        Me.TextBox1.ForeColor = System.Drawing.Color.FromArgb(CType(CType(64, Byte), Integer), CType(CType(64, Byte), Integer), CType(CType(64, Byte), Integer))
-        Me.TextBox1.Location = New System.Drawing.Point(392, 34)
-        Me.TextBox1.Multiline = True
-        Me.TextBox1.Name = "TextBox1"
-        Me.TextBox1.Size = New System.Drawing.Size(265, 63)
-        Me.TextBox1.TabIndex = 6
-        Me.TextBox1.Text = resources.GetString("TextBox1.Text")
+        Me.txtImportSettingsInfo.BackColor = System.Drawing.Color.White
+        Me.txtImportSettingsInfo.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.txtImportSettingsInfo.Enabled = False
+        Me.txtImportSettingsInfo.ForeColor = System.Drawing.Color.FromArgb(CType(CType(64, Byte), Integer), CType(CType(64, Byte), Integer), CType(CType(64, Byte), Integer))
+        Me.txtImportSettingsInfo.Location = New System.Drawing.Point(392, 34)
+        Me.txtImportSettingsInfo.Multiline = True
+        Me.txtImportSettingsInfo.Name = "txtImportSettingsInfo"
+        Me.txtImportSettingsInfo.Size = New System.Drawing.Size(265, 63)
+        Me.txtImportSettingsInfo.TabIndex = 6
+        Me.txtImportSettingsInfo.Text = resources.GetString("txtImportSettingsInfo.Text")
         '
         'txtAuthorItBoilerplateTopic
         '
@@ -206,14 +206,14 @@ Partial Class frmDataImporter
         Me.cmbImportTable.Size = New System.Drawing.Size(246, 21)
         Me.cmbImportTable.TabIndex = 1
         '
-        'Label7
+        'lblBoilerplateTopic
         '
-        Me.Label7.AutoSize = True
-        Me.Label7.Location = New System.Drawing.Point(3, 64)
-        Me.Label7.Name = "Label7"
-        Me.Label7.Size = New System.Drawing.Size(131, 13)
-        Me.Label7.TabIndex = 4
-        Me.Label7.Text = "Author-it Boilerplate Topic:"
+        Me.lblBoilerplateTopic.AutoSize = True
+        Me.lblBoilerplateTopic.Location = New System.Drawing.Point(3, 64)
+        Me.lblBoilerplateTopic.Name = "lblBoilerplateTopic"
+        Me.lblBoilerplateTopic.Size = New System.Drawing.Size(131, 13)
+        Me.lblBoilerplateTopic.TabIndex = 4
+        Me.lblBoilerplateTopic.Text = "Author-it Boilerplate Topic:"
         '
         'lblImportTable
         '
@@ -269,14 +269,14 @@ Partial Class frmDataImporter
         Me.lblMappingTable.TabIndex = 2
         Me.lblMappingTable.Text = "Author-it Object Mapping Worksheet:"
         '
-        'PictureBox1
+        'picBanner
         '
-        Me.PictureBox1.Image = CType(resources.GetObject("PictureBox1.Image"), System.Drawing.Image)
-        Me.PictureBox1.Location = New System.Drawing.Point(-15, -1)
-        Me.PictureBox1.Name = "PictureBox1"
-        Me.PictureBox1.Size = New System.Drawing.Size(700, 111)
-        Me.PictureBox1.TabIndex = 12
-        Me.PictureBox1.TabStop = False
+        Me.picBanner.Image = CType(resources.GetObject("picBanner.Image"), System.Drawing.Image)
+        Me.picBanner.Location = New System.Drawing.Point(-15, -1)
+        Me.picBanner.Name = "picBanner"
+        Me.picBanner.Size = New System.Drawing.Size(700, 111)
+        Me.picBanner.TabIndex = 12
+        Me.picBanner.TabStop = False
         '
         'lblPluginName
         '
@@ -299,15 +299,15 @@ Partial Class frmDataImporter
         Me.lblStep.TabIndex = 14
         Me.lblStep.Text = "0. Step"
         '
-        'LinkLabel1
+        'lnkHelp
         '
-        Me.LinkLabel1.AutoSize = True
-        Me.LinkLabel1.Location = New System.Drawing.Point(7, 533)
-        Me.LinkLabel1.Name = "LinkLabel1"
-        Me.LinkLabel1.Size = New System.Drawing.Size(29, 13)
-        Me.LinkLabel1.TabIndex = 11
-        Me.LinkLabel1.TabStop = True
-        Me.LinkLabel1.Text = "Help"
+        Me.lnkHelp.AutoSize = True
+        Me.lnkHelp.Location = New System.Drawing.Point(7, 533)
+        Me.lnkHelp.Name = "lnkHelp"
+        Me.lnkHelp.Size = New System.Drawing.Size(29, 13)
+        Me.lnkHelp.TabIndex = 11
+        Me.lnkHelp.TabStop = True
+        Me.lnkHelp.Text = "Help"
         '
         'lnkMoreInfo
         '
@@ -325,17 +325,17 @@ Partial Class frmDataImporter
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.White
         Me.ClientSize = New System.Drawing.Size(683, 566)
-        Me.Controls.Add(Me.LinkLabel1)
+        Me.Controls.Add(Me.lnkHelp)
         Me.Controls.Add(Me.lblStep)
         Me.Controls.Add(Me.lblPluginName)
-        Me.Controls.Add(Me.PictureBox1)
+        Me.Controls.Add(Me.picBanner)
         Me.Controls.Add(Me.PanelWelcome)
         Me.Controls.Add(Me.PanelMappings)
         Me.Controls.Add(Me.PanelImportTable)
         Me.Controls.Add(Me.btnBack)
         Me.Controls.Add(Me.btnNext)
         Me.Controls.Add(Me.btnCancel)
-        Me.Controls.Add(Me.PanelSelectExcel)
+        Me.Controls.Add(Me.PanelSelectSource)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximumSize = New System.Drawing.Size(699, 605)
         Me.MinimumSize = New System.Drawing.Size(699, 605)
@@ -344,24 +344,24 @@ Partial Class frmDataImporter
         Me.Text = "frmRunMerge"
         Me.PanelWelcome.ResumeLayout(False)
         Me.PanelWelcome.PerformLayout()
-        Me.PanelSelectExcel.ResumeLayout(False)
-        Me.PanelSelectExcel.PerformLayout()
+        Me.PanelSelectSource.ResumeLayout(False)
+        Me.PanelSelectSource.PerformLayout()
         Me.PanelImportTable.ResumeLayout(False)
         Me.PanelImportTable.PerformLayout()
         Me.PanelMappings.ResumeLayout(False)
         Me.PanelMappings.PerformLayout()
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.picBanner, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
 
-    Friend WithEvents Label1 As Label
+    Friend WithEvents lblImportFrom As Label
     Friend WithEvents btnSelectSource As Button
     Friend WithEvents txtSource As TextBox
     Friend WithEvents dlgOpenSource As OpenFileDialog
     Friend WithEvents PanelWelcome As Panel
-    Friend WithEvents PanelSelectExcel As Panel
+    Friend WithEvents PanelSelectSource As Panel
     Friend WithEvents btnCancel As Button
     Friend WithEvents btnNext As Button
     Friend WithEvents btnBack As Button
@@ -370,18 +370,18 @@ Partial Class frmDataImporter
     Friend WithEvents lblImportTable As Label
     Friend WithEvents PanelMappings As Panel
     Friend WithEvents txtAuthorItBoilerplateTopic As TextBox
-    Friend WithEvents Label7 As Label
+    Friend WithEvents lblBoilerplateTopic As Label
     Friend WithEvents cmbAuthorITMappingWorksheet As ComboBox
     Friend WithEvents lblMappingTable As Label
     Friend WithEvents cmbIDColumn As ComboBox
     Friend WithEvents lblIDField As Label
-    Friend WithEvents PictureBox1 As PictureBox
+    Friend WithEvents picBanner As PictureBox
     Friend WithEvents lblPluginName As Label
     Friend WithEvents lblStep As Label
     Friend WithEvents lblSelectSource As Label
-    Friend WithEvents TextBox1 As TextBox
+    Friend WithEvents txtImportSettingsInfo As TextBox
     Friend WithEvents cmbSourceType As ComboBox
-    Friend WithEvents LinkLabel1 As LinkLabel
+    Friend WithEvents lnkHelp As LinkLabel
     Friend WithEvents btnClearDefaults As Button
     Friend WithEvents lnkMoreInfo As LinkLabel
 End Class

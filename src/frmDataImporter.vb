@@ -35,7 +35,7 @@ Public Class frmDataImporter
     '   Nouns for the selected source type
     Private SourceTypeNoun = "Workbook"
     Private TableNoun = "Worksheet"
-    Private FieldNound = "Column"
+    Private FieldNoun = "Column"
 
     '   Public Variables
     Public MergeParams As Dictionary(Of String, String)
@@ -63,7 +63,7 @@ Public Class frmDataImporter
         dlgOpenSource.ShowDialog()
     End Sub
 
-    Private Sub dlgOpenExcel_FileOk(sender As Object, e As CancelEventArgs) Handles dlgOpenSource.FileOk
+    Private Sub dlgOpenSource_FileOk(sender As Object, e As CancelEventArgs) Handles dlgOpenSource.FileOk
         txtSource.Text = dlgOpenSource.FileName
 
         '   Set the file path
@@ -76,7 +76,7 @@ Public Class frmDataImporter
 
 
     '	Purpose:	Initialization
-    Private Sub frmRunMerge_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmDataImporter_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         '   Set Plugin Name
         Me.Text = APP_NAME
         lblPluginName.Text = APP_NAME_SHORT
@@ -99,8 +99,8 @@ Public Class frmDataImporter
         PanelWelcome.Left = 10
         PanelWelcome.Top = 120
 
-        PanelSelectExcel.Left = 10
-        PanelSelectExcel.Top = 120
+        PanelSelectSource.Left = 10
+        PanelSelectSource.Top = 120
 
         WriteLogDebug(1, "Starting import...")
 
@@ -226,7 +226,7 @@ Public Class frmDataImporter
         WriteLogDebug(5, "Displaying panel: " + CurrentPanel)
         ' CurrentPanel always holds one of the four constants, so exactly one panel is visible.
         PanelWelcome.Visible = (CurrentPanel = PANEL_WELCOME)
-        PanelSelectExcel.Visible = (CurrentPanel = PANEL_SELECT_SOURCE)
+        PanelSelectSource.Visible = (CurrentPanel = PANEL_SELECT_SOURCE)
         PanelImportTable.Visible = (CurrentPanel = PANEL_IMPORT_TABLE)
         PanelMappings.Visible = (CurrentPanel = PANEL_MAPPING)
 
@@ -308,7 +308,7 @@ Public Class frmDataImporter
                     '   Nouns for the labels
                     SourceTypeNoun = "Workbook"
                     TableNoun = "Worksheet"
-                    FieldNound = "Column"
+                    FieldNoun = "Column"
 
                 Case SOURCE_ACCDB
                     dlgOpenSource.Filter = "Access files|*.mdb;*.accdb"
@@ -316,14 +316,14 @@ Public Class frmDataImporter
                     '   Nouns for the labels
                     SourceTypeNoun = "Database"
                     TableNoun = "Table"
-                    FieldNound = "Field"
+                    FieldNoun = "Field"
             End Select
 
             '   Update the labels to reflect the source type selected so far
             lblSelectSource.Text = "Select " & SourceTypeNoun & " to Import:"
             lblImportTable.Text = "Import " & TableNoun & ":"
             lblMappingTable.Text = "Author-it Object Mapping " & TableNoun & ":"
-            lblIDField.Text = "Internal ID " & FieldNound & ":"
+            lblIDField.Text = "Internal ID " & FieldNoun & ":"
 
             WriteLogDebug(4, "End ValidatePanelSourceType")
         End If
@@ -602,11 +602,11 @@ Public Class frmDataImporter
 
     Private Sub cmbSourceType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbSourceType.SelectedIndexChanged
         ' This handler also fires when the combo is bound or set in code. That is why
-        ' frmRunMerge_Load restores txtSource last.
+        ' frmDataImporter_Load restores txtSource last.
         txtSource.Text = ""
     End Sub
 
-    Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
+    Private Sub lnkHelp_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkHelp.LinkClicked
         Help.LaunchHelp(CommonSysVars.HELP_URL & "plugin_data_importer.htm", "")
     End Sub
 
@@ -624,7 +624,7 @@ Public Class frmDataImporter
         End With
     End Sub
 
-    Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs) Handles TextBox1.TextChanged
+    Private Sub txtImportSettingsInfo_TextChanged(sender As Object, e As EventArgs) Handles txtImportSettingsInfo.TextChanged
 
     End Sub
 
