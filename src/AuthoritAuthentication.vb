@@ -29,7 +29,7 @@ Public Class AuthoritAuthentication
         _RunningTimer = DateTime.Now
     End Sub
 
-    Public Sub ReAuthenitcateIfNessary(ByRef response As AuthorIT.API.Dto.LoginResponse)
+    Public Sub ReAuthenticateIfNecessary(ByRef response As AuthorIT.API.Dto.LoginResponse)
         Dim elapsedTime As TimeSpan = DateTime.Now - _RunningTimer
         If Int(elapsedTime.TotalMinutes) > ReAuthenticateTime Then
             Logs.WriteLogDebug(1, "Refreshing token after (min): " & Int(elapsedTime.TotalMinutes))

@@ -47,7 +47,7 @@ Module DataImporterDB
         Return IsOK
     End Function
 
-    Public Function SetSQLServerConnectionString(ByVal ExcelFileName As String) As Boolean
+    Public Function SetSQLServerConnectionString(ByVal FileName As String) As Boolean
         Logs.WriteLogDebug(1, "INSIDE SetSQLServer...")
 
         Dim IsOK As Boolean = True
@@ -412,7 +412,7 @@ Module DataImporterDB
             ByRef MergeIDColumnName As String, _
             ByRef ID As String, _
             ByRef FieldNames As Dictionary(Of String, String), _
-            ByRef TemplateText As Dictionary(Of Integer, TextFragment), _
+            ByRef TemplateFragments As Dictionary(Of Integer, TextFragment), _
             ByRef MergeMappingTable As String, _
             ByRef TopicText As String, _
             ByRef CurrentFolderID As Integer, _
@@ -421,7 +421,7 @@ Module DataImporterDB
         Dim IsOK As Boolean = True
 
         'Build a query using FieldNames that will give a single row from which all of the text field values are queried
-        'resolve all [[fields]] in the TemplateText and build the text
+        'resolve all [[fields]] in the TemplateFragments and build the text
 
         TopicText = ""
 
@@ -443,7 +443,7 @@ Module DataImporterDB
 
             ' Every sequence number gets an entry up front, so fragments with no matching record
             ' join as "" instead of being missing.
-            For Each SeqNumber In TemplateText.Keys
+            For Each SeqNumber In TemplateFragments.Keys
                 ResolvedFragments.Add(SeqNumber, "")
             Next
 
@@ -467,11 +467,11 @@ Module DataImporterDB
                 'Loop through all data records build a resolved topicText of all of the records
                 While dr.Read()
                     'For each fragment - replace the placeholders for the data value with the current record data value
-                    For Each SeqNumber In TemplateText.Keys
+                    For Each SeqNumber In TemplateFragments.Keys
                         'Only replace the data if this a repeating fragment or if this is the first record of data fragment
-                        If TemplateText(SeqNumber).FragmentType = "Repeat" Or (TemplateText(SeqNumber).FragmentType = "Single" And FirstRecord) Then
+                        If TemplateFragments(SeqNumber).FragmentType = "Repeat" Or (TemplateFragments(SeqNumber).FragmentType = "Single" And FirstRecord) Then
                             'Init the Resolved fragment with the current Template fragment
-                            ResolvedFragment = TemplateText(SeqNumber).Text
+                            ResolvedFragment = TemplateFragments(SeqNumber).Text
 
                             'For each field name - replace the the corresponding data field name in ResolvedFragment with the data value from the data
                             For Each CurrentField In FieldNames.Keys
@@ -498,8 +498,8 @@ Module DataImporterDB
                             Logs.WriteLogDebug(3, "Resolved text fragment: " & ResolvedFragment)
 
 
-                            'If flag is set where TemplateText finds an empty paragraph, it will be removed here
-                            If TemplateText(SeqNumber).DeleteIfResolvedToBlank Then
+                            'If flag is set where TemplateFragments finds an empty paragraph, it will be removed here
+                            If TemplateFragments(SeqNumber).DeleteIfResolvedToBlank Then
                                 'test to see if any blank paragraphs that are flagged for removal actually are in this text
                                 Logs.WriteLogDebug(3, "Testing to see if blank paragraphs should be deleted...")
 
@@ -527,7 +527,7 @@ Module DataImporterDB
                                     ' elements without text counts as empty and is removed.
                                     ' Because whitespace is preserved, a paragraph holding only
                                     ' spaces is not empty and stays.
-                                    If xmlnode.InnerText = "" And TemplateText(SeqNumber).DeleteIfResolvedToBlank Then
+                                    If xmlnode.InnerText = "" And TemplateFragments(SeqNumber).DeleteIfResolvedToBlank Then
                                         Logs.WriteLogDebug(3, "Fragment resolved to empty text. Not including in output: " & xmlnode.OuterXml)
                                         Logs.WriteLogDebug(5, "Parent node: " & xmlnode.ParentNode.Name)
 

@@ -375,9 +375,9 @@ Public Class aitextrap_dataimport
         Dim DataTopicDescription As String = ""
         Dim DataTopicText As String = ""
 
-        Dim DataTopicHeading As String = ""
-        Dim SheetHeaders As New Dictionary(Of String, String)  ' Setup as (New String, String)
-        Dim ColumnTypes As New Dictionary(Of String, String)  ' Setup as (New String, String)
+        Dim DefaultIDColumn As String = ""
+        Dim SourceIDs As New Dictionary(Of String, String)  ' Setup as (New String, String)
+        Dim ColumnNames As New Dictionary(Of String, String)  ' Setup as (New String, String)
         Dim TemplateFragments As New Dictionary(Of Integer, TextFragment)
         Dim ThisKey As String
         Dim DefaultParaStyleID As Integer
@@ -394,7 +394,7 @@ Public Class aitextrap_dataimport
         WriteLogDebug(3, "Text Fragment Count: " & TemplateFragments.Count)
 
         'Get Worksheet column names
-        If DataImporterDB.GetColumnNames(MergeParams.Item("MergeImportTable"), "ID", DataTopicHeading, ColumnTypes) = False Then
+        If DataImporterDB.GetColumnNames(MergeParams.Item("MergeImportTable"), "ID", DefaultIDColumn, ColumnNames) = False Then
             WriteLog("ERROR: Could not get column names.")
             ThisSuccess = False
             PerformMerge = ThisSuccess
@@ -402,7 +402,7 @@ Public Class aitextrap_dataimport
         End If
 
         'Get Ids from Work sheet or Table
-        If DataImporterDB.GetIDs(MergeParams.Item("MergeImportTable"), MergeParams.Item("MergeIDColumn"), SheetHeaders) = False Then
+        If DataImporterDB.GetIDs(MergeParams.Item("MergeImportTable"), MergeParams.Item("MergeIDColumn"), SourceIDs) = False Then
             MsgBox("ERROR: Could not get IDs.")
             ThisSuccess = False
             PerformMerge = ThisSuccess
@@ -437,7 +437,7 @@ Public Class aitextrap_dataimport
         Try
             WriteLogDebug(1, "Pre-processing topics (creating missing topics and updating description/headings):")
             ' Pass 1 writes headings and descriptions only; topic text is written in pass 2.
-            For Each ThisKey In SheetHeaders.Keys
+            For Each ThisKey In SourceIDs.Keys
                 WriteLogDebug(1, "    Processing ID: " & ThisKey)
 
 
@@ -446,7 +446,7 @@ Public Class aitextrap_dataimport
                 '   (2) Set the selected column defined for the document heading with the name in [# ] - where # is the number of the column in the sheet.  [# ] columns should be all capital letters, read only and cannot be change without deleting the template and rebuilding. They are set when the template is added to the source.
                 '   (3) Set a column to be the template column name (template text is the same as the related column name)
                 '   (4) When the merge is done, the template text will be replaced in the topic, however the column name text also needs to be updated. This text is not visible and is just stored as a book mark in the text.
-                DataImporterDB.ResolveTemplateHeadings(objectServices, MergeParams.Item("MergeImportTable"), MergeParams.Item("MergeIDColumn"), ThisKey, ColumnTypes, TemplateDescription, DataTopicDescription)
+                DataImporterDB.ResolveTemplateHeadings(objectServices, MergeParams.Item("MergeImportTable"), MergeParams.Item("MergeIDColumn"), ThisKey, ColumnNames, TemplateDescription, DataTopicDescription)
 
                 ' When the returned ID is not an existing object, the row goes to the create
                 ' branch.
@@ -507,18 +507,18 @@ Public Class aitextrap_dataimport
                 Application.DoEvents()
                 ' Checked once per row in each pass, so a long import refreshes the token as it
                 ' goes.
-                AitAuth.ReAuthenitcateIfNessary(response)
+                AitAuth.ReAuthenticateIfNecessary(response)
 
             Next
 
             WriteLogDebug(1, "Updating topics:")
 
             ' By now every row that could be created has a mapping entry.
-            For Each ThisKey In SheetHeaders.Keys
+            For Each ThisKey In SourceIDs.Keys
                 WriteLogDebug(1, "    Processing ID: " & ThisKey)
 
                 ' Now we have to go through the fragments.  
-                If DataImporterDB.ResolveTemplateText(objectServices, hyperlinkService, CharStyles, MergeParams.Item("MergeImportTable"), MergeParams.Item("MergeIDColumn"), ThisKey, ColumnTypes, TemplateFragments, MergeParams.Item("MergeMappingTable"), DataTopicText, CurrentFolderID, ApplicationLicence.IsTrial, DefaultParaStyleID) Then
+                If DataImporterDB.ResolveTemplateText(objectServices, hyperlinkService, CharStyles, MergeParams.Item("MergeImportTable"), MergeParams.Item("MergeIDColumn"), ThisKey, ColumnNames, TemplateFragments, MergeParams.Item("MergeMappingTable"), DataTopicText, CurrentFolderID, ApplicationLicence.IsTrial, DefaultParaStyleID) Then
 
                     WriteLogDebug(3, "====================")
                     WriteLogDebug(3, "Resolved Topic: " & DataTopicText)
@@ -557,7 +557,7 @@ Public Class aitextrap_dataimport
                 End If
 
                 Application.DoEvents()
-                AitAuth.ReAuthenitcateIfNessary(response)
+                AitAuth.ReAuthenticateIfNecessary(response)
             Next
 
 

@@ -99,11 +99,11 @@ Public Class MergeTests
         Dim authentication As New AuthoritAuthentication(context, context.GetServiceInstance(Of Services.Authentication)(), "MainLibrary", "author", "")
         Dim started As DateTime = authentication.RunningTimer
 
-        authentication.ReAuthenitcateIfNessary(Nothing)
+        authentication.ReAuthenticateIfNecessary(Nothing)
         Assert.Equal(started, authentication.RunningTimer)
 
         GetType(AuthoritAuthentication).GetField("_RunningTimer", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(authentication, started.AddSeconds(-61))
-        authentication.ReAuthenitcateIfNessary(Nothing)
+        authentication.ReAuthenticateIfNecessary(Nothing)
         Assert.True(authentication.RunningTimer >= started)
     End Sub
 
