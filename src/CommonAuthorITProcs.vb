@@ -9,14 +9,11 @@ Module CommonAuthorITProcs
         Dim userService As AuthorIT.API.Services.UserAccount
         userService = applicationContext.GetServiceInstance(Of AuthorIT.API.Services.UserAccount)()
 
-        Dim userList As New List(Of AuthorIT.API.Dto.UserAccount)
-        Dim result As Integer
+        Dim userList As List(Of AuthorIT.API.Dto.UserAccount)
 
         userList = userService.GetUsers()
 
-        result = userList.Count()
-
-        Return result
+        Return userList.Count()
     End Function
 
     ''' <summary>
@@ -37,8 +34,8 @@ Module CommonAuthorITProcs
         ' users.
         Dim result As New Dictionary(Of Integer, String)
 
-        Dim groupList As New List(Of AuthorIT.API.Dto.Group)
-        Dim userList As New List(Of AuthorIT.API.Dto.UserAccount)
+        Dim groupList As List(Of AuthorIT.API.Dto.Group)
+        Dim userList As List(Of AuthorIT.API.Dto.UserAccount)
 
         groupList = userService.GetGroups()
 
@@ -57,14 +54,11 @@ Module CommonAuthorITProcs
             Next
         Next
 
+        userService = Nothing
         ' Return count of merged result
-        Dim userCount As Integer
         ' This is the count of distinct user IDs. For example, users 7 and 9 in group A and user 7
         ' again in group B give 2.
-        userCount = result.Count
-
-        userService = Nothing
-        Return userCount
+        Return result.Count
     End Function
 
     ''' <summary>
@@ -79,10 +73,7 @@ Module CommonAuthorITProcs
 
         libraryInfo = libraryService.GetInformation()
 
-        Dim result As String
-        result = libraryInfo.Company
-
-        Return result
+        Return libraryInfo.Company
     End Function
 
     Public Function GetLibraryPath(ByRef applicationContext As AuthorIT.API.ApplicationContext) As String
@@ -93,10 +84,7 @@ Module CommonAuthorITProcs
 
         libraryInfo = libraryService.GetInformation()
 
-        Dim result As String
-        result = libraryInfo.Path
-
-        Return result
+        Return libraryInfo.Path
     End Function
 
     Public Function GetLibraryName(ByRef applicationContext As AuthorIT.API.ApplicationContext) As String
@@ -107,10 +95,7 @@ Module CommonAuthorITProcs
 
         libraryInfo = libraryService.GetInformation()
 
-        Dim result As String
-        result = libraryInfo.Name
-
-        Return result
+        Return libraryInfo.Name
     End Function
 
     ''' <summary>

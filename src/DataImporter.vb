@@ -174,8 +174,7 @@ Module DataImporter
          If myAuthorITTopicID > 0 Then
 
             If objectService.CheckExists(myAuthorITTopicID) Then
-               ' Object type 2 is treated as a topic.
-               If objectService.GetObjectBrief(myAuthorITTopicID).ObjectType = 2 Then
+               If objectService.GetObjectBrief(myAuthorITTopicID).ObjectType = AuthorIT.API.Dto.ObjectType.Topic Then
                   ' Create a new embed tag
                   FindText = "[[Embed:" + InternalTopicID + "]]"
                   ReplaceText = "<tref id=" + Chr(34) + myAuthorITTopicID.ToString + Chr(34) + " />"
@@ -238,7 +237,7 @@ Module DataImporter
             If objectService.CheckExists(myAuthorITTopicID) Then
 
                Dim TargetTopicObjectBrief As AuthorIT.API.Dto.ObjectBrief = objectService.GetObjectBrief(myAuthorITTopicID)
-               If TargetTopicObjectBrief.ObjectType = 2 Then
+               If TargetTopicObjectBrief.ObjectType = AuthorIT.API.Dto.ObjectType.Topic Then
 
                   ' Create a link object for the target topic, using the description of the target topic
                   Dim myHyperlinkObjectID As Integer = GetHyperlinkObjectForTopic(objectService, hyperlinkService, TargetTopicObjectBrief, CurrentFolderID)

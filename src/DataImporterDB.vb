@@ -806,7 +806,7 @@ Module DataImporterDB
                     End If
             End Select
 
-            Logs.WriteLogDebug(3, "Data type: " & CInt(DataType))
+            Logs.WriteLogDebug(3, "Data type: " & DataType)
         End If
 
         Return EscapedValue

@@ -56,7 +56,7 @@ Module Styles
             OldTotalNodes = iTotalNodes
             i = 1
             For Each TextNode As XmlNode In TextNodes
-               Logs.WriteLogDebug(12, "    TextNode.InnerText.ToString: " + TextNode.InnerText.ToString)
+               Logs.WriteLogDebug(12, "    TextNode.InnerText.ToString: " + TextNode.InnerText)
                ' Get the InnerText of the XML node
                Dim NodeMatchText As Boolean
                ' An empty FindText matches every node with the style.
@@ -66,14 +66,14 @@ Module Styles
                      ' Find Exacy Text match
                      If MatchCase = True Then
                         ' Find exact, match case match.
-                        If StrComp(TextNode.InnerText.ToString, FindText, CompareMethod.Binary) = 0 Then
+                        If StrComp(TextNode.InnerText, FindText, CompareMethod.Binary) = 0 Then
                            NodeMatchText = True
                         Else
                            NodeMatchText = False
                         End If
                      Else
                         ' Find exact, not case-sensitive
-                        If StrComp(TextNode.InnerText.ToString, FindText, CompareMethod.Text) = 0 Then
+                        If StrComp(TextNode.InnerText, FindText, CompareMethod.Text) = 0 Then
                            NodeMatchText = True
                         Else
                            NodeMatchText = False
@@ -83,14 +83,14 @@ Module Styles
                      ' Containing match
                      If MatchCase = True Then
                         ' Match case, containing match
-                        If InStr(TextNode.InnerText.ToString, FindText, CompareMethod.Binary) > 0 Then
+                        If InStr(TextNode.InnerText, FindText, CompareMethod.Binary) > 0 Then
                            NodeMatchText = True
                         Else
                            NodeMatchText = False
                         End If
                      Else
                         ' Not case-sensitive, containing match
-                        If InStr(TextNode.InnerText.ToString, FindText, CompareMethod.Text) > 0 Then
+                        If InStr(TextNode.InnerText, FindText, CompareMethod.Text) > 0 Then
                            NodeMatchText = True
                         Else
                            NodeMatchText = False
