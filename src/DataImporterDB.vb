@@ -790,9 +790,7 @@ Module DataImporterDB
             ' DATA_TYPE is the driver's ODBC SQL type code, not a DbType: SQL_CHAR (1) and
             ' SQL_VARCHAR (12) are text, and the long and wide text types are negative.
             Select Case DataType
-                Case 0, 1, 12
-                    EscapedValue = "'" & Replace(IDValue, "'", "''") & "'"
-                Case Is < 0
+                Case 0, 1, 12, Is < 0
                     EscapedValue = "'" & Replace(IDValue, "'", "''") & "'"
                 ' Numeric types go through an invariant Decimal parse. "12.50" stays "12.50",
                 ' "1e3" becomes "1000", and text that does not parse falls back to a quoted
